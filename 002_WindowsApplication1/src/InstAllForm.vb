@@ -79,8 +79,8 @@ Public Class InstAllForm
         blnBatchMode = False
         ' Command() is the whole argument string. Batch mode is on when it starts with "-b" or
         ' "/b", and it closes the form right after the first list load.
-        If Command().Length > 1 Then
-            If Command().StartsWith("-b") Or Command().StartsWith("/b") Then
+        If Interaction.Command().Length > 1 Then
+            If Interaction.Command().StartsWith("-b") Or Interaction.Command().StartsWith("/b") Then
                 blnBatchMode = True
             End If
         End If

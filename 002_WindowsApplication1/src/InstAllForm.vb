@@ -32,6 +32,8 @@ Public Class InstAllForm
     ''' doesn't count as user clicks.
     ''' </summary>
     Private blnInteractive As Boolean
+    ' The ItemCheck handlers' choice, applied again by ListView_ItemChecked.
+    Private mItemCheck As ItemCheckEventArgs
 
     Private Const PROP_CONTENTCLASS As String = "urn:content-class:storeeventreg"
     Private Const PROP_EVENTMETHOD As String = "http://schemas.microsoft.com/exchange/events/EventMethod"
@@ -1406,6 +1408,7 @@ ErrHandler1:
         Dim ListViewItem1 As ListViewItem
         If blnInteractive Then
             blnInteractive = False
+            mItemCheck = e
             ListViewItem1 = Me.ListView1.Items(e.Index)
 
             If ListViewItem1 IsNot Nothing Then
@@ -1442,6 +1445,7 @@ ErrHandler1:
         Dim ListViewItem1 As ListViewItem
         If blnInteractive Then
             blnInteractive = False
+            mItemCheck = e
             ListViewItem1 = Me.ListView3.Items(e.Index)
             If ListViewItem1 IsNot Nothing Then
                 If btnInstall.Text = "Install" Then
@@ -1472,6 +1476,19 @@ ErrHandler1:
             End If
             blnInteractive = True
         End If
+    End Sub
+
+    ''' <summary>
+    ''' Mono's ListView applies a check change even when ItemCheck sets e.NewValue back, so the
+    ''' value that the ItemCheck handlers chose is applied again here.
+    ''' </summary>
+    Private Sub ListView_ItemChecked(ByVal sender As Object, ByVal e As ItemCheckedEventArgs) Handles ListView1.ItemChecked, ListView3.ItemChecked
+        If blnInteractive AndAlso mItemCheck IsNot Nothing AndAlso mItemCheck.Index = e.Item.Index Then
+            blnInteractive = False
+            e.Item.Checked = (mItemCheck.NewValue = CheckState.Checked)
+            blnInteractive = True
+        End If
+        mItemCheck = Nothing
     End Sub
 
     Private Sub btnChange_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnChange.Click

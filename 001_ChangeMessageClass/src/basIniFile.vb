@@ -13,8 +13,8 @@ Module basIniFile
     Private Declare Function WritePrivateProfileString& Lib "kernel32" _
       Alias "WritePrivateProfileStringA" _
       (ByVal lpSectionName As String, _
-      ByVal lpKeyName As String, _
-      ByVal lpString As String, _
+      <Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.LPStr)> ByVal lpKeyName As String, _
+      <Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.LPStr)> ByVal lpString As String, _
       ByVal lpFileName As String)
 
     Public sIniFile As String

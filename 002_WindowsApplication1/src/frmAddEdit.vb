@@ -7,11 +7,16 @@
 Public Class frmAddEdit
 
     Private Sub frmAddEdit_VisibleChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.VisibleChanged
-        If Me.Visible And Me.Text = "New Rule" Then
-            Me.ComboSMTPHeaders.Text = ""
-            Me.ComboAction.SelectedIndex = -1
-            Me.ComboTargets.Text = ""
-            Me.txtPrevURL.Text = ""
+        If Me.Visible Then
+            ' Mono's ShowDialog disables every open form, this one too when cmdEdit has shown it
+            ' before.
+            Me.Enabled = True
+            If Me.Text = "New Rule" Then
+                Me.ComboSMTPHeaders.Text = ""
+                Me.ComboAction.SelectedIndex = -1
+                Me.ComboTargets.Text = ""
+                Me.txtPrevURL.Text = ""
+            End If
         End If
     End Sub
 

@@ -1,8 +1,8 @@
 ''' <summary>
 ''' The rule dialog, used through its default instance. As "New Rule" it opens with empty fields
 ''' and OK adds a row to InstAllForm's ListView2; as "Edit Rule" it shows the row that
-''' FillOutTheForm put in and OK replaces the selected row. OK then saves and reloads the rules.
-''' Cancel changes nothing.
+''' FillOutTheForm put in and OK replaces the selected row (with none selected, it adds one). OK
+''' then saves and reloads the rules. Cancel changes nothing.
 ''' </summary>
 Public Class frmAddEdit
 
@@ -16,6 +16,9 @@ Public Class frmAddEdit
                 Me.ComboAction.SelectedIndex = -1
                 Me.ComboTargets.Text = ""
                 Me.txtPrevURL.Text = ""
+            Else
+                ' FillOutTheForm keeps the row's target in txtPrevURL, for a delete rule too.
+                Me.ComboTargets.Text = Me.txtPrevURL.Text
             End If
         End If
     End Sub
@@ -24,7 +27,7 @@ Public Class frmAddEdit
         Dim ListViewItem1 As ListViewItem
 
         With InstAllForm.ListView2
-            If Me.Text = "Edit Rule" Then
+            If Me.Text = "Edit Rule" And .SelectedItems.Count > 0 Then
                 ListViewItem1 = .SelectedItems(0)
             Else
                 ListViewItem1 = .Items.Add(CStr(.Items.Count + 1))

@@ -35,6 +35,15 @@ Public Class RulesTests
                            Assert.Equal("IPM.Note.X", shown)
                            Assert.Equal({"1|IPM.Note.X|convert to|IPM.Note.Z", "2|IPM.Note.Y|delete|IPM.Trash"}, Rows(form.ListView2))
                            Assert.Contains("TargetMsgClass1=IPM.Note.Z", File.ReadAllLines(IniFile))
+
+                           form.ListView2.Items(1).Selected = True
+                           OnNextDialog("Edit Rule", Sub(dialog)
+                                                         shown = CType(dialog, WindowsApplication1.frmAddEdit).ComboTargets.Text
+                                                         ClickButton(dialog, "OK")
+                                                     End Sub)
+                           form.cmdEdit.PerformClick()
+                           Assert.Equal("IPM.Trash", shown)
+                           Assert.Equal("2|IPM.Note.Y|delete|IPM.Trash", Rows(form.ListView2)(1))
                        End Sub)
     End Sub
 

@@ -110,14 +110,15 @@ static void insert_line(Ini *ini, size_t at, char *line) {
    characters copied. */
 long GetPrivateProfileStringA(const char *section, const char *key, const char *def, char *buf, long size, const char *file) {
     Ini ini;
-    size_t h, k;
+    size_t h, e, k;
     char *value = strdup(def ? def : "");
     long n = 0;
     load(file, &ini);
     h = find_section(&ini, section ? section : "");
     if (h < ini.n && key) {
-        k = find_key(&ini, h + 1, section_end(&ini, h), key);
-        if (k < section_end(&ini, h)) {
+        e = section_end(&ini, h);
+        k = find_key(&ini, h + 1, e, key);
+        if (k < e) {
             char *eq = strchr(ini.line[k], '=') + 1;
             free(value);
             value = trimmed(eq, strlen(eq));

@@ -12,12 +12,14 @@ Public MustInherit Class Sandbox
     Public Shared ReadOnly IniFile As String = Path.Combine(BinFolder, "ChangeMessageClass.ini")
     Protected ReadOnly Folder As String = Path.Combine(Path.GetTempPath(), "cmc-" & Guid.NewGuid().ToString("N"))
     Protected ReadOnly Store As String = Path.Combine(Folder, "store", "exchange")
+    Protected ReadOnly Stubs As String
 
     Protected Sub New()
         Dim repo As String = BinFolder
         Do Until Directory.Exists(Path.Combine(repo, "stubs", "data"))
             repo = Path.GetDirectoryName(repo.TrimEnd("/"c))
         Loop
+        Stubs = Path.Combine(repo, "stubs")
         FileIO.FileSystem.CopyDirectory(Path.Combine(repo, "stubs", "data", "store"), Path.Combine(Folder, "store"))
         Environment.SetEnvironmentVariable("ADODB_STORE_ROOT", Path.Combine(Folder, "store"))
         Environment.SetEnvironmentVariable("ADODB_DIRECTORY_FILE", Path.Combine(repo, "stubs", "data", "directory.txt"))

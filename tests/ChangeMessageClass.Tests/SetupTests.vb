@@ -88,17 +88,16 @@ Public Class SetupTests
 
     <Fact>
     Public Sub TheStatusBarLinkOpensTheSiteInTheBrowser()
-        Dim browser As String = Path.Combine(Folder, "IEXPLORE.EXE")
-        File.WriteAllText(browser, "#!/bin/sh" & vbLf & "echo ""$@"" > """ & browser & ".opened""" & vbLf)
-        Process.Start("chmod", "+x " & browser).WaitForExit()
-        Environment.SetEnvironmentVariable("PATH", Folder & ":" & Environment.GetEnvironmentVariable("PATH"))
+        Dim opened As String = Path.Combine(Folder, "opened.txt")
+        Environment.SetEnvironmentVariable("IEXPLORE_ADDRESS_FILE", opened)
+        Environment.SetEnvironmentVariable("PATH", Path.Combine(Stubs, "bin") & ":" & Environment.GetEnvironmentVariable("PATH"))
         WithLoadedForm(Sub(form)
                            form.ToolStripStatusLabel2.PerformClick()
                            Dim deadline As Date = Now.AddSeconds(10)
-                           Do Until File.Exists(browser & ".opened") OrElse Now > deadline
+                           Do Until File.Exists(opened) OrElse Now > deadline
                                Threading.Thread.Sleep(50)
                            Loop
-                           Assert.Equal(form.ToolStripStatusLabel2.Tag.ToString(), File.ReadAllText(browser & ".opened").Trim())
+                           Assert.Equal(form.ToolStripStatusLabel2.Tag.ToString(), File.ReadAllText(opened).Trim())
                        End Sub)
     End Sub
 End Class

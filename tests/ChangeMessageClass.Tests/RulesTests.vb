@@ -112,4 +112,16 @@ Public Class RulesTests
                            Assert.Equal("downarrow", form.ListView3.Columns(3).ImageKey)
                        End Sub)
     End Sub
+
+    <Fact>
+    Public Sub RefreshAfterSortingByALaterColumnKeepsEachRowsOwnCells()
+        WithLoadedForm(Sub(form)
+                           WindowsApplication1.basGlobals.HandleColumnClick(2, CType(form.ListView3.ListViewItemSorter, WindowsApplication1.ListViewColumnSorter), form.ListView3)
+                           form.cmdRefreshFolders.PerformClick()
+                           Dim rows As ListViewItem() = form.ListView3.Items.Cast(Of ListViewItem)().ToArray()
+                           Assert.Equal({"Alice Smith|asmith|", "Bob Jones|bjones|disabled", "Test One|testone|", "Test Two|testtwo|"}, rows.Select(Function(r) r.Text & "|" & r.SubItems(2).Text & "|" & r.SubItems(3).Text))
+                           Assert.Equal({False, False, True, True}, rows.Select(Function(r) r.Font.Bold))
+                           Assert.Equal({False, False, True, False}, rows.Select(Function(r) r.Checked))
+                       End Sub)
+    End Sub
 End Class

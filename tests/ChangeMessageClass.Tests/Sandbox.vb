@@ -20,9 +20,9 @@ Public MustInherit Class Sandbox
             repo = Path.GetDirectoryName(repo.TrimEnd("/"c))
         Loop
         Stubs = Path.Combine(repo, "stubs")
-        FileIO.FileSystem.CopyDirectory(Path.Combine(repo, "stubs", "data", "store"), Path.Combine(Folder, "store"))
+        FileIO.FileSystem.CopyDirectory(Path.Combine(Stubs, "data", "store"), Path.Combine(Folder, "store"))
         Environment.SetEnvironmentVariable("ADODB_STORE_ROOT", Path.Combine(Folder, "store"))
-        Environment.SetEnvironmentVariable("ADODB_DIRECTORY_FILE", Path.Combine(repo, "stubs", "data", "directory.txt"))
+        Environment.SetEnvironmentVariable("ADODB_DIRECTORY_FILE", Path.Combine(Stubs, "data", "directory.txt"))
         Environment.SetEnvironmentVariable("COMADMIN_CATALOG_FILE", Path.Combine(Folder, "catalog.xml"))
         Environment.SetEnvironmentVariable("COMPUTERNAME", "MAILSRV")
         Environment.SetEnvironmentVariable("USERDNSDOMAIN", "example.local")

@@ -1,16 +1,16 @@
 Option Explicit On 
 
 Module basIniFile
-    Private Declare Function GetPrivateProfileString& Lib "kernel32" _
+    Private Declare Function GetPrivateProfileString% Lib "kernel32" _
       Alias "GetPrivateProfileStringA" _
       (ByVal lpSectionName As String, _
       ByVal lpKeyName As String, _
       ByVal lpDefault As String, _
       ByVal lpbuffurnedString As String, _
-      ByVal nBuffSize As Long, _
+      ByVal nBuffSize As Integer, _
       ByVal lpFileName As String)
 
-    Private Declare Function WritePrivateProfileString& Lib "kernel32" _
+    Private Declare Function WritePrivateProfileString% Lib "kernel32" _
       Alias "WritePrivateProfileStringA" _
       (ByVal lpSectionName As String, _
       <Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.LPStr)> ByVal lpKeyName As String, _

@@ -107,12 +107,12 @@ static void insert_line(Ini *ini, size_t at, char *line) {
 }
 
 /* Copies the key's value, or the default when the key is missing, and returns the number of
-   characters copied. */
-long GetPrivateProfileStringA(const char *section, const char *key, const char *def, char *buf, long size, const char *file) {
+   characters copied. The size and the count are 32-bit, as kernel32's DWORD. */
+unsigned int GetPrivateProfileStringA(const char *section, const char *key, const char *def, char *buf, unsigned int size, const char *file) {
     Ini ini;
     size_t h, e, k;
     char *value = strdup(def ? def : "");
-    long n = 0;
+    unsigned int n = 0;
     load(file, &ini);
     h = find_section(&ini, section ? section : "");
     if (h < ini.n && key) {
@@ -125,7 +125,7 @@ long GetPrivateProfileStringA(const char *section, const char *key, const char *
         }
     }
     if (size > 0) {
-        n = (long)strlen(value) < size - 1 ? (long)strlen(value) : size - 1;
+        n = strlen(value) < size - 1 ? (unsigned int)strlen(value) : size - 1;
         memcpy(buf, value, n);
         buf[n] = 0;
     }
@@ -135,11 +135,11 @@ long GetPrivateProfileStringA(const char *section, const char *key, const char *
 }
 
 /* Writes the key, creating the file and section when needed; a null value removes the key and a
-   null key name removes the whole section. */
-long WritePrivateProfileStringA(const char *section, const char *key, const char *value, const char *file) {
+   null key name removes the whole section. Returns kernel32's 32-bit BOOL. */
+int WritePrivateProfileStringA(const char *section, const char *key, const char *value, const char *file) {
     Ini ini;
     size_t h, e, k;
-    long ok;
+    int ok;
     load(file, &ini);
     h = find_section(&ini, section);
     e = h < ini.n ? section_end(&ini, h) : ini.n;

@@ -552,7 +552,8 @@ ErrHandler1:
     ''' <summary>
     ''' Creates or overwrites the hidden registration item. It returns the folder URL the item was
     ''' written to, or "" on any error. adCreateOverwrite makes a repeat registration replace the
-    ''' item. CommitTrans is reached only when every step succeeded.
+    ''' item. CommitTrans is reached only when every step succeeded; on an error a begun transaction
+    ''' is rolled back. The connection is closed on both paths.
     ''' </summary>
     Public Function CreateRegistrationItem(ByVal FolderURL As String, ByVal SubFolderName As String, ByVal itemName As String, _
                                            ByVal EventMethod As String, ByVal SinkClass As String, _
@@ -560,6 +561,7 @@ ErrHandler1:
 
         Dim cnn As New ADODB.Connection
         Dim rec As New ADODB.Record
+        Dim lTransLevel As Integer
         CreateRegistrationItem = ""
         Err.Clear()
 
@@ -583,7 +585,7 @@ ErrHandler1:
                 CreateRegistrationItem = CreateRegistrationItem & "/" & SubFolderName
             End If
 
-            cnn.BeginTrans()
+            lTransLevel = cnn.BeginTrans()
 
             'create a new item. Give the ADODB.Record object a URL
             rec.Open(CreateRegistrationItem & "/" & itemName, cnn, ADODB.ConnectModeEnum.adModeReadWrite, ADODB.RecordCreateOptionsEnum.adCreateNonCollection Or ADODB.RecordCreateOptionsEnum.adCreateOverwrite, ADODB.RecordOpenOptionsEnum.adDelayFetchFields, "", "")
@@ -613,6 +615,10 @@ ErrHandler1:
             cnn.CommitTrans()
         End If
 ErrHandler1:
+        If Err.Number <> 0 And lTransLevel > 0 Then cnn.RollbackTrans()
+        If cnn.State <> ADODB.ObjectStateEnum.adStateClosed Then
+            cnn.Close()
+        End If
         rec = Nothing
         cnn = Nothing
 
@@ -671,6 +677,9 @@ ErrHandler1:
             rec.DeleteRecord(sWorkingUrl & "/" & itemName)
         End If
 ErrHandler1:
+        If cnn.State <> ADODB.ObjectStateEnum.adStateClosed Then
+            cnn.Close()
+        End If
         rec = Nothing
         cnn = Nothing
 

@@ -37,12 +37,33 @@ Public Class Connection
         _State = ObjectStateEnum.adStateClosed
     End Sub
 
-    ''' <summary>The store writes each change at once, so a transaction has nothing to hold back.</summary>
+    ' In a transaction, each item file written through this connection with its content before it
+    ' (Nothing where there was none); Nothing outside a transaction.
+    Private mUndo As Dictionary(Of String, String)
+
+    ''' <summary>The store writes each change at once; a transaction keeps what it replaces, for RollbackTrans.</summary>
     Public Function BeginTrans() As Integer
+        mUndo = New Dictionary(Of String, String)
         Return 1
     End Function
 
     Public Sub CommitTrans()
+        mUndo = Nothing
+    End Sub
+
+    ''' <summary>Puts back each item file written since BeginTrans.</summary>
+    Public Sub RollbackTrans()
+        For Each written As KeyValuePair(Of String, String) In mUndo
+            If written.Value Is Nothing Then IO.File.Delete(written.Key) Else IO.File.WriteAllText(written.Key, written.Value)
+        Next
+        mUndo = Nothing
+    End Sub
+
+    ''' <summary>Called before an item file is written: in a transaction, keeps its content first.</summary>
+    Friend Sub Writing(ByVal itemPath As String)
+        If mUndo IsNot Nothing AndAlso Not mUndo.ContainsKey(itemPath) Then
+            mUndo(itemPath) = If(IO.File.Exists(itemPath), IO.File.ReadAllText(itemPath), Nothing)
+        End If
     End Sub
 
     Friend Function Query(ByVal sql As String) As List(Of Fields)

@@ -8,6 +8,7 @@ Imports System.Text.RegularExpressions
 Public Class Record
     Private mUrl As String
     Private mPath As String
+    Private mConnection As Connection
 
     Public ReadOnly Property Fields() As New Fields(Me)
     Public ReadOnly Property State() As ObjectStateEnum = ObjectStateEnum.adStateClosed
@@ -30,12 +31,14 @@ Public Class Record
         Dim create As Boolean = CreateOptions <> RecordCreateOptionsEnum.adFailIfNotExists
         mUrl = CStr(Source).TrimEnd("/"c)
         mPath = StoreProvider.MapUrl(mUrl)
+        mConnection = CType(ActiveConnection, Connection)
         _Fields = New Fields(Me)
         If Directory.Exists(mPath) Then
             If Directory.Exists(Path.Combine(mPath, "Inbox")) Then Fields("urn:schemas:httpmail:inbox").Value = mUrl & "/Inbox"
         ElseIf File.Exists(mPath) AndAlso Not (create AndAlso (CreateOptions And RecordCreateOptionsEnum.adCreateOverwrite) <> 0) Then
             StoreProvider.ReadItem(mPath, Fields)
         ElseIf create Then
+            mConnection.Writing(mPath)
             File.WriteAllText(mPath, "")
         Else
             Throw New FileNotFoundException("The object " & mUrl & " was not found.")
@@ -60,6 +63,7 @@ Public Class Record
     End Sub
 
     Friend Sub Save()
+        mConnection.Writing(mPath)
         File.WriteAllLines(mPath, From f In Fields.List Where Not IsDBNull(f.Value) Select f.Name & "=" & Convert.ToString(f.Value))
     End Sub
 End Class

@@ -6,7 +6,7 @@ Module basIniFile
       (ByVal lpSectionName As String, _
       ByVal lpKeyName As String, _
       ByVal lpDefault As String, _
-      ByVal lpbuffurnedString As String, _
+      ByVal lpReturnedString As String, _
       ByVal nBuffSize As Integer, _
       ByVal lpFileName As String)
 

@@ -31,8 +31,8 @@ Public Class ChangeMessageClassCls
                  ByVal bstrURLItem As String, _
                  ByVal lFlags As Integer) Implements Exoledb.IExStoreSyncEvents.OnSyncSave
         Dim i As Integer
-        Dim ws2o As Exoledb.IExStoreDispEventInfo
-        Dim rec2 As ADODB.Record
+        Dim objDispInfo As Exoledb.IExStoreDispEventInfo
+        Dim objItem As ADODB.Record
         Dim strFolderPath As String
         Dim strFolderName As String
         Dim intPosition As Integer
@@ -42,11 +42,11 @@ Public Class ChangeMessageClassCls
         ' statement, so no error reaches the store.
         On Error Resume Next
 
-        ws2o = pEventInfo
-        rec2 = ws2o.EventRecord
+        objDispInfo = pEventInfo
+        objItem = objDispInfo.EventRecord
         ' The name is taken after dropping the last separator. For a parent URL ending "/u/Test/"
         ' this gives "Test". Without a trailing separator, the grandparent's name is used instead.
-        strFolderPath = Replace(rec2.ParentURL, "/", "\")
+        strFolderPath = Replace(objItem.ParentURL, "/", "\")
         intPosition = InStrRev(strFolderPath, "\")
         strFolderName = ""
         If intPosition > 0 Then
@@ -62,9 +62,6 @@ Public Class ChangeMessageClassCls
         If (lFlags And &H1000000) > 0 Then
             If (lFlags And 8) > 0 Then
                 If (lFlags And 2) = 0 Then
-                    Dim objItem As ADODB.Record
-                    objItem = rec2
-
                     If Len(strFolderName) > 0 Then
                         If InStr(1, strFolderName, "test", vbTextCompare) > 0 Then
                             ' Rules are reread on every qualifying save, so INI edits apply

@@ -216,7 +216,7 @@ Public Class InstAllForm
     ''' shows whether its registration item exists.
     ''' </summary>
     Public Sub GetUsersWithMailboxes(ByRef mode As String)
-        Dim Cdm0 As New ADODB.Command
+        Dim Cmd0 As New ADODB.Command
         Dim iCntr As Integer
         Dim ListViewItem2 As New ListViewItem
 
@@ -253,7 +253,7 @@ Public Class InstAllForm
         srchstr = "SELECT adspath, cn, displayname, msExchHomeServerName,mailNickName,mail,userAccountControl " & _
                     "FROM '" & strSearchRoot & "' WHERE MsExchMailboxGuid='*' AND (objectclass='user' OR objectclass='msExchSystemMailbox') ORDER BY cn"
 
-        With Cdm0
+        With Cmd0
             .ActiveConnection = Me.cnn
             .CommandText = srchstr
             .Properties("searchscope").Value = ActiveDs.ADS_SCOPEENUM.ADS_SCOPE_SUBTREE
@@ -269,7 +269,7 @@ Public Class InstAllForm
 
         Dim rs0 As ADODB.Recordset = Nothing
 
-        rs0 = Cdm0.Execute
+        rs0 = Cmd0.Execute
 
         iCntr = 0
 
@@ -461,7 +461,7 @@ Public Class InstAllForm
         End If
 
         rs0 = Nothing
-        Cdm0 = Nothing
+        Cmd0 = Nothing
     End Sub
 
     ''' <summary>
@@ -937,11 +937,11 @@ ErrHandler1:
     End Sub
 
     Private Sub cmdDelete_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdDelete.Click
-        Dim iAns As Microsoft.VisualBasic.MsgBoxStyle = MsgBoxStyle.Exclamation + MsgBoxStyle.YesNo + _
+        Dim msgStyle As Microsoft.VisualBasic.MsgBoxStyle = MsgBoxStyle.Exclamation + MsgBoxStyle.YesNo + _
                 MsgBoxStyle.DefaultButton2
         If Me.ListView2.SelectedItems.Count > 0 Then
             Dim retVal As Microsoft.VisualBasic.MsgBoxResult
-            retVal = MsgBox("Are you sure you want to delete selected rule?", iAns, Me.Text)
+            retVal = MsgBox("Are you sure you want to delete selected rule?", msgStyle, Me.Text)
 
             If retVal = MsgBoxResult.Yes Then
                 StartAction()
@@ -963,10 +963,10 @@ ErrHandler1:
     Private Sub cmdDeleteAll_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdDeleteAll.Click
 
         Dim retVal As Microsoft.VisualBasic.MsgBoxResult
-        Dim iAns As Microsoft.VisualBasic.MsgBoxStyle = MsgBoxStyle.Exclamation + MsgBoxStyle.YesNo + _
+        Dim msgStyle As Microsoft.VisualBasic.MsgBoxStyle = MsgBoxStyle.Exclamation + MsgBoxStyle.YesNo + _
             MsgBoxStyle.DefaultButton2
 
-        retVal = MsgBox("Are you sure you want to delete all rules?", iAns, Me.Text)
+        retVal = MsgBox("Are you sure you want to delete all rules?", msgStyle, Me.Text)
         If retVal = MsgBoxResult.Yes Then
             StartAction()
 
@@ -1170,7 +1170,7 @@ ErrHandler1:
         Dim sURL1 As String
 
         Dim MatchScope As String = "ANY"
-        Dim SUb_FOLDER As String = "StoreEvents/GlobalEvents"
+        Dim SUB_FOLDER As String = "StoreEvents/GlobalEvents"
         Const ITEM_NAME As String = "ChangeMessageClass.reg"
         Const ON_SYNC_SAVE As String = "onsyncsave"
         Const PROG_ID As String = "ChangeMessageClass.ChangeMessageClass.ChangeMessageClassCls"
@@ -1199,22 +1199,22 @@ ErrHandler1:
                     sResult = ""
                     If (sUname <> "" And sUemail <> "") Then
                         sWorkingUrl = "http://" & ComputerName & "/exadmin/" & sUemail & "/mbx/" & sUname
-                        sResult = CreateRegistrationItem(sWorkingUrl, SUb_FOLDER, ITEM_NAME, ON_SYNC_SAVE, PROG_ID, MatchScope, " WHERE ""DAV:ishidden"" = FALSE", Me.txtPriority.Text, False)
+                        sResult = CreateRegistrationItem(sWorkingUrl, SUB_FOLDER, ITEM_NAME, ON_SYNC_SAVE, PROG_ID, MatchScope, " WHERE ""DAV:ishidden"" = FALSE", Me.txtPriority.Text, False)
                     End If
 
                     If sUname <> "" AndAlso sResult = "" Then
                         sWorkingUrl = FolderURL & "/" & sUname
                         If sURL1 = "" Then
                             ' Errors are shown here only when no display-name attempt follows.
-                            sResult = CreateRegistrationItem(sWorkingUrl, SUb_FOLDER, ITEM_NAME, ON_SYNC_SAVE, PROG_ID, MatchScope, " WHERE ""DAV:ishidden"" = FALSE", Me.txtPriority.Text, True)
+                            sResult = CreateRegistrationItem(sWorkingUrl, SUB_FOLDER, ITEM_NAME, ON_SYNC_SAVE, PROG_ID, MatchScope, " WHERE ""DAV:ishidden"" = FALSE", Me.txtPriority.Text, True)
                         Else
-                            sResult = CreateRegistrationItem(sWorkingUrl, SUb_FOLDER, ITEM_NAME, ON_SYNC_SAVE, PROG_ID, MatchScope, " WHERE ""DAV:ishidden"" = FALSE", Me.txtPriority.Text, False)
+                            sResult = CreateRegistrationItem(sWorkingUrl, SUB_FOLDER, ITEM_NAME, ON_SYNC_SAVE, PROG_ID, MatchScope, " WHERE ""DAV:ishidden"" = FALSE", Me.txtPriority.Text, False)
                         End If
                     End If
 
                     If sURL1 <> "" AndAlso sResult = "" Then
                         sWorkingUrl = FolderURL & "/" & sURL1
-                        sResult = CreateRegistrationItem(sWorkingUrl, SUb_FOLDER, ITEM_NAME, ON_SYNC_SAVE, PROG_ID, MatchScope, " WHERE ""DAV:ishidden"" = FALSE", Me.txtPriority.Text, True)
+                        sResult = CreateRegistrationItem(sWorkingUrl, SUB_FOLDER, ITEM_NAME, ON_SYNC_SAVE, PROG_ID, MatchScope, " WHERE ""DAV:ishidden"" = FALSE", Me.txtPriority.Text, True)
                     End If
                     If Len(sResult) > 0 Then
                         Me.ListView1.Items(i).ForeColor = Color.Black
@@ -1232,21 +1232,21 @@ ErrHandler1:
                     ' FolderURL1, then the display name under both.
                     sWorkingUrl = FolderURL & "/" & sUname
 
-                    bYes = RemoveItem(sWorkingUrl, SUb_FOLDER, ITEM_NAME, False)
+                    bYes = RemoveItem(sWorkingUrl, SUB_FOLDER, ITEM_NAME, False)
                     If Not bYes Then
                         sWorkingUrl = FolderURL1 & "/" & sUname
-                        bYes = RemoveItem(sWorkingUrl, SUb_FOLDER, ITEM_NAME, False)
+                        bYes = RemoveItem(sWorkingUrl, SUB_FOLDER, ITEM_NAME, False)
                     End If
 
                     If sURL1 <> "" Then
                         If Not bYes Then
                             sWorkingUrl = FolderURL & "/" & sURL1
-                            bYes = RemoveItem(sWorkingUrl, SUb_FOLDER, ITEM_NAME, False)
+                            bYes = RemoveItem(sWorkingUrl, SUB_FOLDER, ITEM_NAME, False)
                         End If
 
                         If Not bYes Then
                             sWorkingUrl = FolderURL1 & "/" & sURL1
-                            bYes = RemoveItem(sWorkingUrl, SUb_FOLDER, ITEM_NAME, False)
+                            bYes = RemoveItem(sWorkingUrl, SUB_FOLDER, ITEM_NAME, False)
                         End If
                     End If
 
@@ -1257,7 +1257,7 @@ ErrHandler1:
                         ' All deletes failed, so the last URL tried is queried. 0 means there is
                         ' no item to remove and the row counts as done. -1 or 1 leaves it red for
                         ' another try.
-                        nRecCount = CheckItemExists(sWorkingUrl, SUb_FOLDER, ITEM_NAME, " AND ""DAV:ishidden"" = true AND ""DAV:isfolder"" = false ", False, cnn1)
+                        nRecCount = CheckItemExists(sWorkingUrl, SUB_FOLDER, ITEM_NAME, " AND ""DAV:ishidden"" = true AND ""DAV:isfolder"" = false ", False, cnn1)
                         If nRecCount = 0 Then
                             Me.ListView1.Items(i).ForeColor = Color.Black
                         Else
@@ -1301,7 +1301,7 @@ ErrHandler1:
 
         ' SHALLOW limits the sink to the inbox itself. Store-wide registration uses ANY.
         Dim MatchScope As String = "SHALLOW"
-        Dim SUb_FOLDER As String = "inbox"
+        Dim SUB_FOLDER As String = "inbox"
         Const ITEM_NAME As String = "ChangeMessageClass.reg"
         Const ON_SYNC_SAVE As String = "onsyncsave"
         Const PROG_ID As String = "ChangeMessageClass.ChangeMessageClass.ChangeMessageClassCls"
@@ -1332,17 +1332,17 @@ ErrHandler1:
                     If sUname <> "" AndAlso sResult = "" Then
                         sWorkingUrl = FolderURL & "/" & sUname
                         If sURL1 = "" Then
-                            sResult = CreateRegistrationItem(sWorkingUrl, SUb_FOLDER, ITEM_NAME, ON_SYNC_SAVE, PROG_ID, MatchScope, " WHERE ""DAV:ishidden"" = FALSE", Me.txtPriority.Text, False)
+                            sResult = CreateRegistrationItem(sWorkingUrl, SUB_FOLDER, ITEM_NAME, ON_SYNC_SAVE, PROG_ID, MatchScope, " WHERE ""DAV:ishidden"" = FALSE", Me.txtPriority.Text, False)
                             If sResult = "" Then
                                 sWorkingUrl = FolderURL1 & "/" & sUname
-                                sResult = CreateRegistrationItem(sWorkingUrl, SUb_FOLDER, ITEM_NAME, ON_SYNC_SAVE, PROG_ID, MatchScope, " WHERE ""DAV:ishidden"" = FALSE", Me.txtPriority.Text, True)
+                                sResult = CreateRegistrationItem(sWorkingUrl, SUB_FOLDER, ITEM_NAME, ON_SYNC_SAVE, PROG_ID, MatchScope, " WHERE ""DAV:ishidden"" = FALSE", Me.txtPriority.Text, True)
                             End If
 
                         Else
-                            sResult = CreateRegistrationItem(sWorkingUrl, SUb_FOLDER, ITEM_NAME, ON_SYNC_SAVE, PROG_ID, MatchScope, " WHERE ""DAV:ishidden"" = FALSE", Me.txtPriority.Text, False)
+                            sResult = CreateRegistrationItem(sWorkingUrl, SUB_FOLDER, ITEM_NAME, ON_SYNC_SAVE, PROG_ID, MatchScope, " WHERE ""DAV:ishidden"" = FALSE", Me.txtPriority.Text, False)
                             If sResult = "" Then
                                 sWorkingUrl = FolderURL1 & "/" & sUname
-                                sResult = CreateRegistrationItem(sWorkingUrl, SUb_FOLDER, ITEM_NAME, ON_SYNC_SAVE, PROG_ID, MatchScope, " WHERE ""DAV:ishidden"" = FALSE", Me.txtPriority.Text, False)
+                                sResult = CreateRegistrationItem(sWorkingUrl, SUB_FOLDER, ITEM_NAME, ON_SYNC_SAVE, PROG_ID, MatchScope, " WHERE ""DAV:ishidden"" = FALSE", Me.txtPriority.Text, False)
                             End If
 
                         End If
@@ -1350,10 +1350,10 @@ ErrHandler1:
 
                     If sURL1 <> "" AndAlso sResult = "" Then
                         sWorkingUrl = FolderURL & "/" & sURL1
-                        sResult = CreateRegistrationItem(sWorkingUrl, SUb_FOLDER, ITEM_NAME, ON_SYNC_SAVE, PROG_ID, MatchScope, " WHERE ""DAV:ishidden"" = FALSE", Me.txtPriority.Text, False)
+                        sResult = CreateRegistrationItem(sWorkingUrl, SUB_FOLDER, ITEM_NAME, ON_SYNC_SAVE, PROG_ID, MatchScope, " WHERE ""DAV:ishidden"" = FALSE", Me.txtPriority.Text, False)
                         If sResult = "" Then
                             sWorkingUrl = FolderURL1 & "/" & sURL1
-                            sResult = CreateRegistrationItem(sWorkingUrl, SUb_FOLDER, ITEM_NAME, ON_SYNC_SAVE, PROG_ID, MatchScope, " WHERE ""DAV:ishidden"" = FALSE", Me.txtPriority.Text, True)
+                            sResult = CreateRegistrationItem(sWorkingUrl, SUB_FOLDER, ITEM_NAME, ON_SYNC_SAVE, PROG_ID, MatchScope, " WHERE ""DAV:ishidden"" = FALSE", Me.txtPriority.Text, True)
                         End If
                     End If
                     If Len(sResult) > 0 Then
@@ -1367,28 +1367,28 @@ ErrHandler1:
                     End If
                 Else
                     sWorkingUrl = FolderURL & "/" & sUname
-                    bYes = RemoveItem(sWorkingUrl, SUb_FOLDER, ITEM_NAME, False)
+                    bYes = RemoveItem(sWorkingUrl, SUB_FOLDER, ITEM_NAME, False)
                     If Not bYes Then
                         sWorkingUrl = FolderURL1 & "/" & sUname
-                        bYes = RemoveItem(sWorkingUrl, SUb_FOLDER, ITEM_NAME, False)
+                        bYes = RemoveItem(sWorkingUrl, SUB_FOLDER, ITEM_NAME, False)
                     End If
 
                     If sURL1 <> "" Then
                         If Not bYes Then
                             sWorkingUrl = FolderURL & "/" & sURL1
-                            bYes = RemoveItem(sWorkingUrl, SUb_FOLDER, ITEM_NAME, False)
+                            bYes = RemoveItem(sWorkingUrl, SUB_FOLDER, ITEM_NAME, False)
                         End If
 
                         If Not bYes Then
                             sWorkingUrl = FolderURL1 & "/" & sURL1
-                            bYes = RemoveItem(sWorkingUrl, SUb_FOLDER, ITEM_NAME, False)
+                            bYes = RemoveItem(sWorkingUrl, SUB_FOLDER, ITEM_NAME, False)
                         End If
                     End If
 
                     If bYes Then
                         Me.ListView3.Items(i).ForeColor = Color.Black
                     Else
-                        nRecCount = CheckItemExists(sWorkingUrl, SUb_FOLDER, ITEM_NAME, " AND ""DAV:ishidden"" = true AND ""DAV:isfolder"" = false ", False, cnn1)
+                        nRecCount = CheckItemExists(sWorkingUrl, SUB_FOLDER, ITEM_NAME, " AND ""DAV:ishidden"" = true AND ""DAV:isfolder"" = false ", False, cnn1)
                         If nRecCount = 0 Then
                             Me.ListView3.Items(i).ForeColor = Color.Black
                         Else

@@ -118,11 +118,11 @@ Public Sub RemoveComPlusApp(ByVal strAppName As String)
     For i = 0 To oAppCollection.Count - 1
         oAppsItem = oAppCollection.Item(i)         'CollectionName.Item(Index) & getting item at index (Nothing if none present)
         If Not oAppsItem Is Nothing Then
-            Dim sT As String = oAppsItem.Name
+            Dim sName As String = oAppsItem.Name
             ' The name is copied first so the item reference is dropped before the collection
             ' changes.
             oAppsItem = Nothing
-            If StrComp(sT, strAppName, CompareMethod.Text) = 0 Then
+            If StrComp(sName, strAppName, CompareMethod.Text) = 0 Then
                 ' Removing shifts the later indexes down, so the loop must stop after the first
                 ' removal.
                 oAppCollection.Remove(i)

@@ -862,11 +862,9 @@ ErrHandler1:
     Public Sub RefreshButtons()
 
         If Not CheckComPlusAppExists("ChangeMessageClass") Then
-            Dim strDummy As String
             ' Dir returns "" when the DLL is missing next to the application, and then nothing can
             ' be installed.
-            strDummy = Dir(ThisApp.AppPath & "\ChangeMessageClass.dll")
-            If strDummy = "" Then
+            If Dir(ThisApp.AppPath & "\ChangeMessageClass.dll") = "" Then
                 Me.btnInstall.Enabled = False
                 Me.cmdCheckAll.Enabled = False
                 Me.cmdCheckAllSW.Enabled = False
@@ -1059,8 +1057,6 @@ ErrHandler1:
 
     Public Sub btnEnable()
         Dim i As Long
-        Dim j As Long
-        j = 0
         i = 0
 
         On Error Resume Next
@@ -1071,12 +1067,9 @@ ErrHandler1:
             .cmdDeleteAll.Enabled = (.ListView2.Items.Count() > 0)
 
             If i > 0 Then
-                j = .ListView2.SelectedItems(0).Index
-
                 .cmdDelete.Enabled = True
                 .cmdEdit.Enabled = True
             Else
-                j = -1
                 .cmdDelete.Enabled = False
                 .cmdEdit.Enabled = False
             End If

@@ -41,7 +41,7 @@ Public Function CheckComPlusAppExists(ByVal strAppName As String) As Boolean
                     ' application name and a dot, e.g. "ChangeMessageClass.X". This prefix test is
                     ' case-sensitive, unlike the name test above.
                     If StrComp(Mid(oCompCollItem.Name, 1, Len(strAppName) + 1), strAppName & ".", CompareMethod.Binary) = 0 Then
-                        If oCompCollItem.Value("ConstructionEnabled") = CBool(True) Then
+                        If oCompCollItem.Value("ConstructionEnabled") = True Then
                             ' Appending "" turns an unset value into an empty string so Len does
                             ' not fail.
                             If Len(oCompCollItem.Value("ConstructorString") & "") > 0 Then
@@ -191,7 +191,7 @@ Public Sub AddComPlusApp(ByVal strAppName As String, ByVal Ident As String, ByVa
         oCompCollection.Populate()
         For Each oCompCollItem In oCompCollection
             If StrComp(Mid(oCompCollItem.Name, 1, Len(strAppName) + 1), strAppName & ".", CompareMethod.Binary) = 0 Then
-                oCompCollItem.Value("ConstructionEnabled") = CBool(True)
+                oCompCollItem.Value("ConstructionEnabled") = True
                 oCompCollItem.Value("ConstructorString") = ConstructorString
                 ' Only the first component with the matching prefix gets the constructor string.
                 oCompCollection.SaveChanges()

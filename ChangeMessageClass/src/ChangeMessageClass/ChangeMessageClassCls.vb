@@ -1,6 +1,5 @@
 Option Explicit On 
 Imports ChangeMessageClass.ChangeMessageClass
-Imports System.IO
 
 Namespace ChangeMessageClass
 ''' <summary>
@@ -36,7 +35,6 @@ Public Class ChangeMessageClassCls
         Dim strFolderPath As String
         Dim strFolderName As String
         Dim intPosition As Integer
-        Dim sw As StreamWriter = Nothing
 
         ' Any failure, such as a missing field or empty rule arrays, moves on to the next
         ' statement, so no error reaches the store.
